@@ -40,7 +40,7 @@ Public Class SiteTests
     <Fact> Public Sub OpenShowsForm1WithTheCategoriesInIdOrder()
         Dim page = Open()
         Assert.Contains("id=""Form1""", page)
-        Assert.Equal(Sql("SELECT group_concat(CategoryID) FROM tblCategories"), Categories(page))
+        Assert.Equal(Sql("SELECT group_concat(CategoryID) FROM (SELECT CategoryID FROM tblCategories ORDER BY CategoryID)"), Categories(page))
     End Sub
 
     <Fact> Public Sub SaveStoresThePostAndItsCategoryLinkAndShowsForm2()
