@@ -29,5 +29,5 @@ fastcgi-mono-server4 /applications=/:"$PWD/src" /socket=tcp:127.0.0.1:9090 >"$ru
 echo $! >"$run/mono.pid"
 nginx -p "$run" -c nginx.conf
 url=http://127.0.0.1:$port/mobileAdd.aspx
-for i in $(seq 120); do curl -so /dev/null "$url" && break || sleep 1; done
+for i in $(seq 120); do curl -sfo /dev/null "$url" && break || sleep 1; done
 echo "$url"
