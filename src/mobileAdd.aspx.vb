@@ -49,6 +49,9 @@ Public Class mobileAdd
         Dim strDescription As String
         Dim strCategories As String
 
+        ' Command raises Click after validating, so a failed validator must stop the save here.
+        If Not IsValid Then Exit Sub
+
         strTitle = txtTitle.Text
         strDescription = txtDescription.Text
         ' The value is split on ";" later, so every piece must be an integer category ID.

@@ -52,13 +52,9 @@ Namespace Global.System.Web.UI.MobileControls
         End Property
     End Class
 
-    ''' <summary>A button that raises Click only when it needs no validation or the page is valid.</summary>
+    ''' <summary>A button that validates the page when CausesValidation is set, then raises Click.</summary>
     Public Class Command
         Inherits WebControls.Button
-
-        Protected Overrides Sub OnClick(ByVal e As EventArgs)
-            If Not CausesValidation OrElse Page.IsValid Then MyBase.OnClick(e)
-        End Sub
     End Class
 
 End Namespace
