@@ -113,16 +113,18 @@ Public Class mobileAdd
         objCommand.Parameters.Add("@Description", strDescription)
 
         objConnection.Open()
-        intResult = objCommand.ExecuteNonQuery()
+        Try
+            intResult = objCommand.ExecuteNonQuery()
 
-        ' Determine the ID of the new record so that we can
-        ' correctly insert the category link record.
-        objCommand.CommandText = "SELECT @@IDENTITY"
-        ' @@IDENTITY is tracked per connection, so this must run on the insert's connection before
-        ' Close.
-        intNewBlogId = Integer.Parse(CStr(objCommand.ExecuteScalar()))
-
-        objConnection.Close()
+            ' Determine the ID of the new record so that we can
+            ' correctly insert the category link record.
+            objCommand.CommandText = "SELECT @@IDENTITY"
+            ' @@IDENTITY is tracked per connection, so this must run on the insert's connection before
+            ' Close.
+            intNewBlogId = Integer.Parse(CStr(objCommand.ExecuteScalar()))
+        Finally
+            objConnection.Close()
+        End Try
 
         ' Explode the categories into an array of categories.
         arrCategories = strCategories.Split(";"c)
@@ -155,8 +157,11 @@ Public Class mobileAdd
         objCommand.Parameters.Add("@CategoryID", intCategoryID)
 
         objConnection.Open()
-        intResult = objCommand.ExecuteNonQuery()
-        objConnection.Close()
+        Try
+            intResult = objCommand.ExecuteNonQuery()
+        Finally
+            objConnection.Close()
+        End Try
 
         Return intResult
     End Function
